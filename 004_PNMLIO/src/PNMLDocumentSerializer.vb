@@ -222,7 +222,7 @@ Public Class PNMLDocumentSerializer
                 Dim n As String
                 If actorsNode IsNot Nothing Then
                     For Each actnode As XmlNode In actorsNode
-                        n = getElementValue(actnode("text"), False, False)
+                        n = pnmlAttributeValue(actnode, "name", False)
                         newRole.AddActor(n)
                     Next
                 End If

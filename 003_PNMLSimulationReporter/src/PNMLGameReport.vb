@@ -1,6 +1,4 @@
 Imports System.Collections.Hashtable
-Imports System.Collections.IDictionary
-Imports System.Collections.IDictionaryEnumerator
 Imports PNML
 
 
@@ -216,7 +214,7 @@ Public Class PNMLGameReport
 		''' </summary>
 		Public Sub ReflectConsumption(ByVal job As PNMLJob, ByVal trans As PNMLTransition, _
 				ByVal now As Double, ByVal processingTime As Double)
-			If trans.IsEmitor Then Return
+			If trans.IsEmitter Then Return
 			'we are not interested in generation->generation consumptions (e.g. unary labeled)
 			If Not IsUsed(Me) Then
 				_startTime = now
@@ -246,7 +244,7 @@ Public Class PNMLGameReport
 			_cycleTime = _endTime - _startTime
 			'assumes _startTime is correct
 			_lastSink = trans
-			If trans.IsEmitor Then
+			If trans.IsEmitter Then
 				_nrUnemittedCases -= 1
 				_nrEmittedCases += 1
 				_waitingSince = now   'case waits for the first process

@@ -54,8 +54,8 @@ Namespace UserControls
 		<System.Diagnostics.DebuggerStepThrough()> _
 		Private Sub InitializeComponent()
 			Me.components = New System.ComponentModel.Container
-			Me.dgReportByCase = New PNMLSimulationReporter.UserControls.AutoResizingDataGrid(components)
-			Me.dgReportAggregated = New PNMLSimulationReporter.UserControls.AutoResizingDataGrid(components)
+			Me.dgReportByCase = New AutoResizingDataGrid(components)
+			Me.dgReportAggregated = New AutoResizingDataGrid(components)
 			Me.cbShowCaseList = New System.Windows.Forms.CheckBox
 			Me.cbOnlyEmitorToCollector = New System.Windows.Forms.CheckBox
 			Me.cbOnlyComplete = New System.Windows.Forms.CheckBox
@@ -68,7 +68,7 @@ Namespace UserControls
 			Me.splReports2 = New System.Windows.Forms.Splitter
 			Me.gbReportByCase = New System.Windows.Forms.GroupBox
 			Me.gbReportResources = New System.Windows.Forms.GroupBox
-			Me.dgReportOnResources = New PNMLSimulationReporter.UserControls.AutoResizingDataGrid(components)
+			Me.dgReportOnResources = New AutoResizingDataGrid(components)
 			Me.gbReportAggregated = New System.Windows.Forms.GroupBox
 			Me.cbAverageTotals = New System.Windows.Forms.CheckBox
 			Me.ucCurrentSimulationCounts = New PNMLSimulationReporter.UserControls.CurrentSimulationCounts

@@ -1,0 +1,77 @@
+' A net read with PNMLIO, played by PNMLGameState and reported on by the reporter controls.
+Imports System.Windows.Forms
+Imports PNML
+Imports PNMLSimulationReporter.UserControls
+
+Public Class ReporterTests
+    ''' <summary>Arrive (emitter, 4) feeds check (clerk, 3, cost 1 + 2 a time unit), then ship (clerk, 1), then archive (collector).</summary>
+    Friend Const orderNet As String =
+        "<pnml><net id='n1'><roles><role id='r1'><name><text>clerk</text></name><actor><name><text>Ann</text></name></actor></role></roles>" &
+        "<place id='p1'/><place id='p2'/><place id='p3'/>" &
+        "<transition id='t0'><name><text>arrive</text></name><processingTime><mean><text>4</text></mean></processingTime></transition>" &
+        "<transition id='t1'><name><text>check</text></name><roles><role ref='r1'/></roles><cost><fixed><text>1</text></fixed><variable><text>2</text></variable></cost>" &
+        "<processingTime><mean><text>3</text></mean></processingTime></transition>" &
+        "<transition id='t2'><name><text>ship</text></name><roles><role ref='r1'/></roles><processingTime><mean><text>1</text></mean></processingTime></transition>" &
+        "<transition id='t3'><name><text>archive</text></name></transition>" &
+        "<arc id='a0' source='t0' target='p1'/><arc id='a1' source='p1' target='t1'/><arc id='a2' source='t1' target='p2'/>" &
+        "<arc id='a3' source='p2' target='t2'/><arc id='a4' source='t2' target='p3'/><arc id='a5' source='p3' target='t3'/></net></pnml>"
+
+    Friend Shared Function Read(ByVal pnml As String) As PNMLDocument
+        Return PNMLIO.PNMLIO.Import(PNMLIO.PNMLIO.XmlStringReader(pnml))
+    End Function
+
+    Private Shared Function table(ByVal reporter As RunReporter, ByVal grid As String) As DataTable
+        Return DirectCast(DirectCast(reporter.Controls.Find(grid, True)(0), DataGrid).DataSource, DataTable)
+    End Function
+
+    <Fact>
+    Public Sub ReportFollowsTheFiringsOfAMonitoredGame()
+        Dim gs As New PNMLGameState(Read(orderNet))
+        Dim reporter As New RunReporter()
+        reporter.StartMonitoring(gs)
+        Assert.True(reporter.CanReport)
+        For i As Integer = 1 To 12
+            Assert.True(gs.Step())
+        Next
+        ' At time 8 case 1 is archived, case 2 is being checked and case 3 is arriving.
+        Assert.Equal(8.0, gs.Now)
+        Assert.Equal(3, gs.Cases.Count)
+        reporter.Report()
+
+        Dim byCase As DataTable = table(reporter, "dgReportByCase")
+        Dim first As DataRow = byCase.Select("case = 1")(0)
+        Assert.Equal("yes", first("completed?"))
+        Assert.Equal(4.0, first("cycle time"))
+        Assert.Equal(4.0, first("work time"))
+        Assert.Equal(7.0, first("cost"))
+        Assert.Equal("no", byCase.Select("case = 2")(0)("completed?"))
+
+        Dim aggregated As DataTable = table(reporter, "dgReportAggregated")
+        Dim row As DataRow = aggregated.Select("completed = 1")(0)
+        Assert.Equal("arrive", DirectCast(row("from"), PNMLTransition).name)
+        Assert.Equal("archive", DirectCast(row("to"), PNMLTransition).name)
+        Assert.Equal(1, row("collected"))
+        Assert.Equal(7.0, row("cost"))
+
+        ' The clerk worked 3 + 1 of the 8 time units and is 3 more into the next check.
+        Dim resources As DataTable = table(reporter, "dgReportOnResources")
+        Assert.Equal("clerk", resources.Rows(0)("rolename"))
+        Assert.Equal(50.0, CDbl(resources.Rows(0)("% busy")), 6)
+    End Sub
+
+    <Fact>
+    Public Sub NothingIsReportedWithoutAGameOrAWayFromEmitterToCollector()
+        Dim reporter As New RunReporter()
+        Assert.False(reporter.CanReport)
+        Dim noCollector As PNMLDocument = Read(orderNet.Replace("<arc id='a5' source='p3' target='t3'/>", ""))
+        Dim gs As New PNMLGameState(noCollector)
+        reporter.StartMonitoring(gs)
+        For i As Integer = 1 To 6
+            gs.Step()
+        Next
+        Assert.False(reporter.CanReport)
+        reporter.Report()
+        Assert.Null(table(reporter, "dgReportAggregated"))
+        Assert.Null(table(reporter, "dgReportByCase"))
+    End Sub
+End Class

@@ -48,8 +48,8 @@ Public Class ReporterTests
 
         Dim aggregated As DataTable = table(reporter, "dgReportAggregated")
         Dim row As DataRow = aggregated.Select("completed = 1")(0)
-        Assert.Equal("arrive", DirectCast(row("from"), PNMLTransition).name)
-        Assert.Equal("archive", DirectCast(row("to"), PNMLTransition).name)
+        Assert.Equal("arrive", row("from").ToString())
+        Assert.Equal("archive", row("to").ToString())
         Assert.Equal(1, row("collected"))
         Assert.Equal(7.0, row("cost"))
 
@@ -57,6 +57,25 @@ Public Class ReporterTests
         Dim resources As DataTable = table(reporter, "dgReportOnResources")
         Assert.Equal("clerk", resources.Rows(0)("rolename"))
         Assert.Equal(50.0, CDbl(resources.Rows(0)("% busy")), 6)
+    End Sub
+
+    <Fact>
+    Public Sub CompetingCollectorsBothCollectOverARun()
+        ' Place out is the only input of both pay and reject.
+        Dim gs As New PNMLGameState(Read("<pnml><net id='n1'><place id='out'/>" &
+            "<transition id='arrive'><processingTime><mean><text>1</text></mean></processingTime></transition>" &
+            "<transition id='pay'/><transition id='reject'/><arc id='a0' source='arrive' target='out'/>" &
+            "<arc id='a1' source='out' target='pay'/><arc id='a2' source='out' target='reject'/></net></pnml>"))
+        Dim reporter As New RunReporter()
+        reporter.StartMonitoring(gs)
+        Do While gs.NrOfCasesCompleted < 40
+            Assert.True(gs.Step())
+        Loop
+        reporter.Report()
+        Dim aggregated As DataTable = table(reporter, "dgReportAggregated")
+        For Each collector As String In {"pay", "reject"}
+            Assert.Contains(aggregated.Rows.Cast(Of DataRow)(), Function(r) r("to").ToString() = collector AndAlso CInt(r("collected")) > 0)
+        Next
     End Sub
 
     <Fact>

@@ -1,7 +1,8 @@
 ' Reads the PNML file named on the command line and shows a form that plays the net until 10 cases
 ' are completed (the stop condition chosen on its MaxSimulationCounts), feeding the counts of the
 ' game state to the RunReporter as it goes. When the run stops the reporter reports, and the
-' aggregated and resource reports are also printed to standard output.
+' aggregated and resource reports are also printed to standard output. A net the reporter cannot
+' report on is not played: a line says so and the window shows the reporter's notice.
 Imports PNML
 Imports PNMLSimulationReporter.UserControls
 
@@ -42,16 +43,16 @@ Public Class ReportForm
         MyBase.OnShown(e)
         Dim gs As New PNMLGameState(_doc)
         _reporter.StartMonitoring(gs)
+        If Not _reporter.CanReport Then
+            Console.WriteLine("no report: the net moves no tokens from an emitter to a collector")
+            Return
+        End If
         Do While Not stopConditionHolds(gs) AndAlso gs.Step()
             _reporter.CurrentTime.Value = gs.Now
             _reporter.CurrentNrCasesGenerated.Value = gs.Cases.Count
             _reporter.CurrentNrCasesCompleted.Value = gs.NrOfCasesCompleted
         Loop
         Console.WriteLine("stopped at time " & gs.Now & " with " & gs.Cases.Count & " cases generated and " & gs.NrOfCasesCompleted & " completed")
-        If Not _reporter.CanReport Then
-            Console.WriteLine("no report: the net moves no tokens from an emitter to a collector")
-            Return
-        End If
         _reporter.Report()
         print("dgReportAggregated")
         print("dgReportOnResources")
@@ -62,7 +63,7 @@ Public Class ReportForm
         If table Is Nothing Then Return
         Console.WriteLine(String.Join(" | ", table.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName)))
         For Each row As DataRow In table.Rows
-            Console.WriteLine(String.Join(" | ", row.ItemArray.Select(Function(v) If(TypeOf v Is PNMLObject, DirectCast(v, PNMLObject).name, v.ToString()))))
+            Console.WriteLine(String.Join(" | ", row.ItemArray))
         Next
     End Sub
 End Class

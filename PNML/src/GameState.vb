@@ -1,7 +1,7 @@
 ' The state of a simulation of a document: the tokens in its places, the jobs its transitions
 ' are busy with, and the simulated time. Each call of [Step] handles one event: it starts a job
-' on a transition that is enabled now, or else lets time run to the end of the earliest job and
-' lets that job produce its tokens.
+' on a transition chosen at random among those enabled now, or else lets time run to the end of
+' the earliest job and lets that job produce its tokens.
 Imports PNMLUtilities
 
 Namespace PNML
@@ -117,7 +117,8 @@ Namespace PNML
 
         ''' <summary>Handles the next event; False when nothing can happen any more.</summary>
         Public Function [Step]() As Boolean
-            For Each trans As PNMLTransition In Document.AllNodes().OfType(Of PNMLTransition)()
+            ' The first enabled one in a random order is a random choice among the enabled ones.
+            For Each trans As PNMLTransition In Document.AllNodes().OfType(Of PNMLTransition)().OrderBy(Function(t) CType(_random, IUniform01RandomGenerator).NextDouble)
                 If tryToStart(trans) Then Return True
             Next
             If transitionMarking.Jobs.Count = 0 Then Return False

@@ -10,6 +10,10 @@ Namespace PNML
         Public Property id As String
         Public Property name As String = ""
         Public Property description As String = ""
+
+        Public Overrides Function ToString() As String
+            Return PNMLImaging.Features.NameToDisplay(Me)
+        End Function
     End Class
 
     Public MustInherit Class PNMLNetElement

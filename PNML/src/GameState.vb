@@ -81,7 +81,7 @@ Namespace PNML
     Public Class PNMLGameState
         Private _consumptionHandlers As PNMLJobHandler
         Private _productionHandlers As PNMLJobHandler
-        Private _random As New Uniform01RandomGenerator()
+        Private _random As IUniform01RandomGenerator = New Uniform01RandomGenerator()
 
         Public ReadOnly Property Document As PNMLDocument
         Public ReadOnly Property Now As Double
@@ -118,7 +118,7 @@ Namespace PNML
         ''' <summary>Handles the next event; False when nothing can happen any more.</summary>
         Public Function [Step]() As Boolean
             ' The first enabled one in a random order is a random choice among the enabled ones.
-            For Each trans As PNMLTransition In Document.AllNodes().OfType(Of PNMLTransition)().OrderBy(Function(t) CType(_random, IUniform01RandomGenerator).NextDouble)
+            For Each trans As PNMLTransition In Document.AllNodes().OfType(Of PNMLTransition)().OrderBy(Function(t) _random.NextDouble)
                 If tryToStart(trans) Then Return True
             Next
             If transitionMarking.Jobs.Count = 0 Then Return False
@@ -208,7 +208,7 @@ Namespace PNML
         Private Sub finish(ByVal job As PNMLJob)
             Dim outputs As IEnumerable(Of PNMLTransPlaceArc) = job.trans.OutputArcs()
             If job.trans.firingSemantics = PNMLTransition.e_firingSemantics.xor AndAlso outputs.Any() Then
-                Dim draw As Double = CType(_random, IUniform01RandomGenerator).NextDouble * outputs.Sum(Function(a) job.trans.OutputWeight(a.PlaceNode))
+                Dim draw As Double = _random.NextDouble * outputs.Sum(Function(a) job.trans.OutputWeight(a.PlaceNode))
                 Dim chosen As PNMLTransPlaceArc = outputs.Last()
                 For Each a As PNMLTransPlaceArc In outputs
                     draw -= job.trans.OutputWeight(a.PlaceNode)

@@ -28,9 +28,9 @@ namespace BPMN2PNML {
 		/// Takes a BPMN XmlReader and turns it into a PNML XmlReader.
 		/// </summary>
 		public XmlReader Translate(XmlReader bpmnReader) {
-			// The calls nest inside out: biflow removal runs first, its output reader feeds
-			// element mapping, and subnet reduction runs last.
-			return pnmlSubnetReductionFilter.Translate(bpml2pnmlFilter.Translate(pnmlBiflowRemovalFilter.Translate(bpmnReader)));
+			// The calls nest inside out: element mapping runs first, biflow removal works on its
+			// PNML, and subnet reduction runs last.
+			return pnmlSubnetReductionFilter.Translate(pnmlBiflowRemovalFilter.Translate(bpml2pnmlFilter.Translate(bpmnReader)));
 		}
 	}
 }

@@ -60,6 +60,41 @@ Public Class ReporterTests
     End Sub
 
     <Fact>
+    Public Sub ANewGameIsReportedWithItsOwnWaitingTimes()
+        ' Cases arrive each time unit and the clerk checks one in 3, so case 2 waits from time 2.
+        Dim net As String = orderNet.Replace("<text>4</text>", "<text>1</text>")
+        Dim reporter As New RunReporter()
+        Dim first As New PNMLGameState(Read(net))
+        reporter.StartMonitoring(first)
+        Do While first.Now < 8
+            first.Step()
+        Loop
+        reporter.Report()
+        Dim gs As New PNMLGameState(Read(net))
+        reporter.StartMonitoring(gs)
+        Do While gs.Now < 3
+            gs.Step()
+        Loop
+        reporter.Report()
+        Assert.Equal(1.0, table(reporter, "dgReportByCase").Select("case = 2")(0)("wait time"))
+    End Sub
+
+    <Fact>
+    Public Sub TimeBetweenEventsLeavesOutACaseNotStartedYet()
+        ' A stock token is used from time 0 to 2 while case 1 is still arriving.
+        Dim gs As New PNMLGameState(Read("<pnml><net id='n1'><place id='stock'><initialMarking><text>1</text></initialMarking></place><place id='p1'/>" &
+            "<transition id='arrive'><processingTime><mean><text>4</text></mean></processingTime></transition>" &
+            "<transition id='use'><processingTime><mean><text>2</text></mean></processingTime></transition><transition id='archive'/>" &
+            "<arc id='a0' source='arrive' target='p1'/><arc id='a1' source='p1' target='archive'/><arc id='a2' source='stock' target='use'/></net></pnml>"))
+        Dim reporter As New PNMLSimulationReporter.PNMLGameReporter()
+        reporter.Monitor(gs)
+        For i As Integer = 1 To 3
+            Assert.True(gs.Step())
+        Next
+        Assert.Equal(2.0, reporter.TotalTimeBetweenEvents)
+    End Sub
+
+    <Fact>
     Public Sub CompetingCollectorsBothCollectOverARun()
         ' Place out is the only input of both pay and reject.
         Dim gs As New PNMLGameState(Read("<pnml><net id='n1'><place id='out'/>" &

@@ -117,6 +117,8 @@ Public Class PNMLGameReport
 			' taken as it stands.
 			If Double.IsNegativeInfinity(_startTime) Then
 				result._startTime = otherCr._startTime
+			ElseIf Double.IsNegativeInfinity(otherCr._startTime) Then
+				result._startTime = _startTime
 			Else
 				result._startTime = Math.Min(_startTime, otherCr._startTime)
 			End If

@@ -16,6 +16,7 @@ Public Class PNMLGameReporter
     Private _gameState As PNMLGameState
     Private _startTime As Double = Double.NegativeInfinity
     Private _totalRoleTime As IMap2Double = New Map2Double(0#)
+    Private _waitingTimesUpdatedAt As Double = Double.NegativeInfinity
 
     Public Sub New()
         MyBase.New()
@@ -41,6 +42,7 @@ Public Class PNMLGameReporter
             _totalRoleTime = New Map2Double(0#)
             _startTime = Double.NegativeInfinity
         End If
+        _waitingTimesUpdatedAt = Double.NegativeInfinity
         Me.Clear()
     End Sub
 
@@ -74,7 +76,7 @@ Public Class PNMLGameReporter
     Private Sub reflectConsumption(ByVal job As PNMLJob, ByVal trans As PNMLTransition, ByVal processingTime As Double)
         If _gameState Is Nothing Then Exit Sub
 
-        Me(job.work.tokenCase).ReflectConsumption(job, trans, _gameState.Now, processingTime)
+        Me(If(job.work Is Nothing, Nothing, job.work.tokenCase)).ReflectConsumption(job, trans, _gameState.Now, processingTime)
 
         ' Work with no worker, or a worker with no role, adds no role time.
         If Not job.worker Is Nothing AndAlso Not job.worker.Role Is Nothing Then
@@ -113,12 +115,12 @@ Public Class PNMLGameReporter
     End Function
 
     Private Sub updateWaitingTimes()
-        ' Kept per reporter, so waiting times are updated at most once for each simulation time.
-        Static lastTime As Double = Double.NegativeInfinity
-        If _gameState.Now > lastTime Then
-            lastTime = _gameState.Now
+        ' Kept per reporter and reset by Monitor, so waiting times are updated at most once for
+        ' each simulation time of the monitored state.
+        If _gameState.Now > _waitingTimesUpdatedAt Then
+            _waitingTimesUpdatedAt = _gameState.Now
             For Each pnmlCase As PNMLCase In Me.Cases
-                Me(pnmlCase).UpdateWaitingTime(lastTime)
+                Me(pnmlCase).UpdateWaitingTime(_waitingTimesUpdatedAt)
             Next
             Me(Nothing).UpdateWaitingTime(Me.Now)
         End If

@@ -162,10 +162,11 @@ Namespace UserControls
 				cbOnlyEmitorToCollector.Visible = True
 				cbOnlyComplete.Visible = True
 			Else
-				' Select the modes that would show detailed statistics in the original series only
-				_onlyEmitorToCollector = True
-				_onlyComplete = True
-				_averageTotals = True
+				' Select the modes that would show detailed statistics in the original series only;
+				' ticking the boxes lets their handlers set the flags and report again
+				cbOnlyEmitorToCollector.Checked = True
+				cbOnlyComplete.Checked = True
+				cbAverageTotals.Checked = True
 
 				cbAverageTotals.Visible = False
 				cbOnlyEmitorToCollector.Visible = False
@@ -381,6 +382,7 @@ Namespace UserControls
 			Catch ex As Exception
 				' treat the dataGrid content as invalidated when an unexpected
 				' exception occurs
+				emptyReports()
 			End Try
 			' Outside the Try, so layout resumes after Exit Try and after a caught exception.
 			lbWarningNoReport.ResumeLayout()

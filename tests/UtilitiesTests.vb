@@ -58,5 +58,20 @@ Public Class UtilitiesTests
         Dim e As New ErlangDistribution
         e.Mean = 1 : e.Deviation = 0.6
         Assert.Equal(3.0, e.NrExponentialDraws)
+        ' A deviation far above the mean still leaves a random Erlang of that mean.
+        e.Deviation = 2
+        Assert.Equal(1.0, e.NrExponentialDraws)
+        Assert.Equal(1.08, e.Mean, 6)
+    End Sub
+
+    <Fact>
+    Public Sub LimitedDoubleLeavesAnUndefinedValueUndefined()
+        Dim inner As New DoubleObservable(5)
+        Dim notified As Integer = 0
+        inner.AddObserver(Sub() notified += 1)
+        Dim limited As New LtdDoubleObservable(inner, 0, 1)
+        Assert.False(limited.IsDefined)
+        Assert.False(limited.Clone().IsDefined)
+        Assert.Equal(0, notified)
     End Sub
 End Class

@@ -52,11 +52,10 @@ Public Class LtdDoubleObservable
         _doble = doble
         _min = minimum
         _max = maximum
-        ' Reassigning the current value pushes it through the clamp, so a wrapped value
-        ' outside the range is pulled in at construction. This uses the wrapped Value setter,
-        ' which for DoubleObservable defines an undefined value and notifies when anything
-        ' changes.
-        Value = Value
+        ' Reassigning the current value pushes it through the clamp, so a defined wrapped
+        ' value outside the range is pulled in at construction. This uses the wrapped Value
+        ' setter, which notifies when anything changes; an undefined value stays undefined.
+        If IsDefined Then Value = Value
     End Sub
 
     Public Property IsDefined() As Boolean Implements IDoubleDefinable.IsDefined
@@ -70,7 +69,9 @@ Public Class LtdDoubleObservable
 
     Public Property Value() As Double Implements IDoubleDefinable.Value
         Get
-            Return _doble.Value
+            ' Clamped here as well, since a change of the defined flag resets the wrapped value
+            ' to its own default, which may lie outside the range.
+            Return Math.Min(Math.Max(_doble.Value, _min), _max)
         End Get
         Set(ByVal value As Double)
             ' Example with range 0 to 1: 1.5 is stored as 1 and -2 as 0; if the minimum

@@ -354,7 +354,12 @@ Public Class ErlangDistribution
             ' even (2.5 becomes 2) and throws outside the Int32 range. The Deviation setter
             ' computes a fractional shape, so results land near the requested values: mean 1
             ' with deviation 0.6 gives scale 0.36 and shape 2.78, rounded to 3, so the mean
-            ' then reads 1.08.
+            ' then reads 1.08. A positive shape that would round to 0, the fixed value, becomes
+            ' 1 with the scale multiplied by the shape, so the mean stays as it was.
+            If value > 0 AndAlso Convert.ToInt32(value) = 0 Then
+                ExponentialMean *= value
+                value = 1
+            End If
             MyBase.NrExponentialDraws = Convert.ToInt32(value)
         End Set
     End Property

@@ -60,7 +60,7 @@ exists:
         myTableStyle.MappingName = ""
         myTableStyle.RowHeadersVisible = False
 
-        myTextBoxColumnStyle.Format = "#######0.##"
+        myTextBoxColumnStyle.Format = DoubleFormat
         myTextBoxColumnStyle.FormatInfo = Nothing
         myTextBoxColumnStyle.MappingName = ""
         myTextBoxColumnStyle.Width = 90

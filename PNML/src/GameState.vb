@@ -158,7 +158,7 @@ Namespace PNML
         ''' </summary>
         Private Function tryToStart(ByVal trans As PNMLTransition) As Boolean
             Dim worker As IPNMLActor = freeActor(trans)
-            If worker Is Nothing AndAlso Not CType(trans.PossibleRoles(), Collections.IPNMLRolesRO).IsEmpty() Then Return False
+            If worker Is Nothing AndAlso Not trans.PossibleRoles().IsEmpty() Then Return False
             Dim work As PNMLTokenContent = Nothing
             Dim consumed As New List(Of KeyValuePair(Of PNMLPlace, List(Of PNMLTokenContent)))
             If trans.IsEmitter Then

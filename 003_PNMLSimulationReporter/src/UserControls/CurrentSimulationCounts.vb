@@ -55,18 +55,18 @@ Public Class CurrentSimulationCounts
         If CurrentTime.IsDefined Then
             ' Shows up to two decimals and drops trailing zeros, so 12.345 shows "12.35" and 3.0
             ' shows "3".
-            lbNow.Text = CurrentTime.Value.ToString("#######0.##")
+            lbNow.Text = CurrentTime.Value.ToString(DoubleFormat)
         End If
     End Sub
     Private Sub reflectCurrentNrCasesGenerated()
         If CurrentNrCasesGenerated.IsDefined Then
             ' For an integer the ".##" part never adds digits, so 42 shows "42".
-            lbNrCasesGenerated.Text = CurrentNrCasesGenerated.Value.ToString("#######0.##")
+            lbNrCasesGenerated.Text = CurrentNrCasesGenerated.Value.ToString(DoubleFormat)
         End If
     End Sub
     Private Sub reflectCurrentNrCasesCompleted()
         If CurrentNrCasesCompleted.IsDefined Then
-            lbNrCasesCompleted.Text = CurrentNrCasesCompleted.Value.ToString("#######0.##")
+            lbNrCasesCompleted.Text = CurrentNrCasesCompleted.Value.ToString(DoubleFormat)
         End If
     End Sub
 #End Region

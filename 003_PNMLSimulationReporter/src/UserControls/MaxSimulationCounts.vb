@@ -60,7 +60,7 @@ Namespace UserControls
 			If MaxTime.IsDefined Then
 				' Shows at least one integer digit and up to two decimals, for example 12.345 as
 				' "12.35" and 0 as "0".
-				nudMaxTime.Text = MaxTime.Value.ToString("#######0.##")
+				nudMaxTime.Text = MaxTime.Value.ToString(DoubleFormat)
 				' Checking the button here also runs its CheckedChanged handler. Because the limit
 				' is already defined, its value is not reseeded.
 				rbMaxTime.Checked = True
@@ -72,7 +72,7 @@ Namespace UserControls
 		Private Sub reflectMaxNrCasesGenerated()
 			If MaxNrCasesGenerated.IsDefined Then
 				nudMaxNrCasesGenerated.Text = _
-				   MaxNrCasesGenerated.Value.ToString("#######0.##")
+				   MaxNrCasesGenerated.Value.ToString(DoubleFormat)
 				rbMaxNrCasesGenerated.Checked = True
 			Else
 				rbMaxNrCasesGenerated.Checked = False
@@ -82,7 +82,7 @@ Namespace UserControls
 		Private Sub reflectMaxNrCasesCompleted()
 			If MaxNrCasesCompleted.IsDefined Then
 				nudMaxNrCasesCompleted.Text = _
-				   MaxNrCasesCompleted.Value.ToString("#######0.##")
+				   MaxNrCasesCompleted.Value.ToString(DoubleFormat)
 				rbMaxNrCasesCompleted.Checked = True
 			Else
 				rbMaxNrCasesCompleted.Checked = False

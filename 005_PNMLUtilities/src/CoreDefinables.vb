@@ -71,14 +71,18 @@ Public Class LtdDoubleObservable
         Get
             ' Clamped here as well, since a change of the defined flag resets the wrapped value
             ' to its own default, which may lie outside the range.
-            Return Math.Min(Math.Max(_doble.Value, _min), _max)
+            Return clamp(_doble.Value)
         End Get
         Set(ByVal value As Double)
-            ' Example with range 0 to 1: 1.5 is stored as 1 and -2 as 0; if the minimum
-            ' exceeds the maximum, every value becomes the maximum.
-            _doble.Value = Math.Min(Math.Max(value, _min), _max)
+            _doble.Value = clamp(value)
         End Set
     End Property
+
+    Private Function clamp(ByVal value As Double) As Double
+        ' Example with range 0 to 1: 1.5 becomes 1 and -2 becomes 0; if the minimum
+        ' exceeds the maximum, every value becomes the maximum.
+        Return Math.Min(Math.Max(value, _min), _max)
+    End Function
 
     Public Sub AddObserver(ByVal obs As ObserverDelegate) Implements IDoubleObservable.AddObserver
         _doble.AddObserver(obs)
